@@ -20,7 +20,7 @@ Module Main
             Dim xSettings As New XmlReaderSettings
             ' DTDs are ignored so the feed's DOCTYPE is not processed.
             xSettings.DtdProcessing = DtdProcessing.Ignore
-            Using xR As XmlReader = XmlReader.Create(mPADLoc, xSettings)
+            Using xR As XmlReader = XmlReader.Create(GetSetting("Movica", "Preferences", "UpdateFeed", mPADLoc), xSettings)
                 xD.Load(xR)
             End Using
             Dim mVer As String

@@ -64,6 +64,15 @@ Partial Public Class frmMain
     Private Const FOF_ALLOWUNDO As Short = 64          'Determines delete to recyclebin
     Private Const FOF_NOCONFIRMATION As Short = 16        'Determines if confirming and etc. windows appear
 
+    Private Enum wFuncs As Short
+        FO_DELETE = frmMain.FO_DELETE
+    End Enum
+
+    Private Enum FILEOP_FLAGS As Short
+        FOF_ALLOWUNDO = frmMain.FOF_ALLOWUNDO
+        FOF_NOCONFIRMATION = frmMain.FOF_NOCONFIRMATION
+    End Enum
+
     Public Sub New()
         MyBase.New()
 

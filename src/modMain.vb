@@ -1,0 +1,12 @@
+''' <summary>
+''' How the trace shows a message: black, red or blue.
+''' </summary>
+Public Module modMain
+
+    Public Enum MessageType
+        AsUsual
+        Failure
+        Success
+    End Enum
+
+End Module
