@@ -72,11 +72,13 @@ Public MustInherit Class AbstractMediaHandler
     ''' that the parts are numbered from.
     ''' </summary>
     Public Function GetSplitName(ByVal Name As String, Optional ByVal Index As Integer = 0) As String
+        Return SplitName(Name, If(Index > 0, "_" & Index.ToString("000"), ""))
+    End Function
+
+    Private Function SplitName(ByVal Name As String, ByVal Suffix As String) As String
         Dim Folder As String = Path.GetDirectoryName(Name)
         If Len(Folder) = 0 Then Folder = Path.GetDirectoryName(mInputFile)
-        Name = Path.GetFileNameWithoutExtension(Name)
-        If Index > 0 Then Name &= "_" & Index.ToString("000")
-        Return Path.Combine(Folder, Name & mExtension)
+        Return Path.Combine(Folder, Path.GetFileNameWithoutExtension(Name) & Suffix & mExtension)
     End Function
 
     ''' <summary>
@@ -103,6 +105,13 @@ Public MustInherit Class AbstractMediaHandler
     ''' encoded again at the first file's picture size, so that files whose streams differ join.
     ''' </summary>
     Public Function Join(ByVal Files() As String, ByVal OutFile As String) As Boolean
+        ' A concat list ends quietly at a file that can't be opened.
+        For Each F As String In Files
+            If Not File.Exists(F) Then
+                mOwner.UpdateRTF(F & ": not found" & vbCrLf, MessageType.Failure)
+                Return False
+            End If
+        Next
         If Not Me("ForceJoin") Then Return Concat(Array.ConvertAll(Files, AddressOf Entry), OutFile)
 
         Dim Inputs As New StringBuilder
@@ -123,10 +132,7 @@ Public MustInherit Class AbstractMediaHandler
     ''' Splits the input into parts of PartSeconds each, the last one holding what is left.
     ''' </summary>
     Public Function Split(ByVal Name As String, ByVal PartSeconds As Double, ByVal Duration As Double) As Boolean
-        For i As Integer = 1 To Parts(PartSeconds, Duration)
-            If Not Cut((i - 1) * PartSeconds, PartSeconds, GetSplitName(Name, i)) Then Return False
-        Next
-        Return True
+        Return SplitParts(Name, PartSeconds) IsNot Nothing
     End Function
 
     Public Function Split(ByVal Name As String, ByVal Pieces As Short, ByVal Duration As Double) As Boolean
@@ -140,19 +146,35 @@ Public MustInherit Class AbstractMediaHandler
     Public Function Split(ByVal Name As String, ByVal SizeKB As Integer) As Boolean
         Dim Duration As Double = Val(Probe("-show_entries format=duration", mInputFile))
         Dim Limit As Long = SizeKB * 1024L
-        Dim Largest As Long
+        Dim Parts() As String
 
         If Duration = 0 Then Return False
         Dim PartSeconds As Double = Duration * Limit / New FileInfo(mInputFile).Length
         Do
-            If PartSeconds < 0.1 OrElse Not Split(Name, PartSeconds, Duration) Then Return False
-            Largest = 0
-            For i As Integer = 1 To Parts(PartSeconds, Duration)
-                Largest = Math.Max(Largest, New FileInfo(GetSplitName(Name, i)).Length)
-            Next
+            Parts = SplitParts(Name, PartSeconds)
+            If Parts Is Nothing Then Return False
+            Dim Largest As Long = Parts.Max(Function(Part) New FileInfo(Part).Length)
             If Largest <= Limit Then Return True
             PartSeconds *= Limit / Largest * 0.9
+            If PartSeconds < 0.1 Then Return False
         Loop
+    End Function
+
+    ''' <summary>
+    ''' Splits the input at each multiple of PartSeconds, copied from the key frame that follows
+    ''' it, or with FrameAccurate encoded again with a key frame there; returns the parts written,
+    ''' Nothing on failure.
+    ''' </summary>
+    Private Function SplitParts(ByVal Name As String, ByVal PartSeconds As Double) As String()
+        Dim List As String = Path.GetTempFileName()
+        Dim Pattern As String = SplitName(Name, "_%03d")
+        Dim Coding As String = "-c copy"
+        If Me("FrameAccurate") Then Coding = mCodecs & " -force_key_frames expr:gte(t,n_forced*" & Num(PartSeconds) & ")"
+
+        If Ffmpeg("-i " & Quote(mInputFile) & " " & Coding & " -f segment -segment_time " & Num(PartSeconds) & " -reset_timestamps 1 -segment_start_number 1 -segment_list " & Quote(List) & " " & Quote(Pattern)) Then
+            SplitParts = Array.ConvertAll(File.ReadAllLines(List), Function(Part) Path.Combine(Path.GetDirectoryName(Pattern), Part))
+        End If
+        File.Delete(List)
     End Function
 
     ''' <summary>
@@ -167,10 +189,6 @@ Public MustInherit Class AbstractMediaHandler
             Run("ffprobe", "-v error -show_entries format=filename,format_long_name,duration,size,bit_rate:stream=index,codec_type,codec_long_name,width,height,r_frame_rate,sample_rate,channels " & Quote(F))
         Next
     End Sub
-
-    Private Shared Function Parts(ByVal PartSeconds As Double, ByVal Duration As Double) As Integer
-        Return CInt(Math.Ceiling(Math.Round(Duration / PartSeconds, 6)))
-    End Function
 
     ''' <summary>
     ''' Writes Length seconds of the input from Start into OutFile: copied from the key frame at

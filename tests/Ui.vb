@@ -32,15 +32,22 @@ Friend Module Ui
     End Function
 
     ''' <summary>
-    ''' How long the video of a file lasts, by its frames (25 a second); 0 for a file ffprobe can't read.
+    ''' What ffprobe reads of a file's first video stream, such as "stream=width".
+    ''' </summary>
+    Function Probe(ByVal File As String, ByVal Entry As String) As String
+        Dim Start As New ProcessStartInfo("ffprobe", "-v quiet -count_frames -select_streams v:0 -show_entries " & Entry & " -of csv=p=0 """ & File & """")
+        Start.UseShellExecute = False
+        Start.RedirectStandardOutput = True
+        Using P As Process = Process.Start(Start)
+            Return P.StandardOutput.ReadToEnd().Trim()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' How long the video of a file lasts, by its frames (25 a second).
     ''' </summary>
     Function Seconds(ByVal File As String) As Double
-        Dim Probe As New ProcessStartInfo("ffprobe", "-v quiet -count_frames -select_streams v:0 -show_entries stream=nb_read_frames -of csv=p=0 """ & File & """")
-        Probe.UseShellExecute = False
-        Probe.RedirectStandardOutput = True
-        Using P As Process = Process.Start(Probe)
-            Return Val(P.StandardOutput.ReadToEnd()) / 25
-        End Using
+        Return Val(Probe(File, "stream=nb_read_frames")) / 25
     End Function
 
     Function WriteFeed(ByVal Version As String) As String
@@ -49,12 +56,16 @@ Friend Module Ui
     End Function
 
     ''' <summary>
-    ''' Shows a new main window, its update feed at Version. The runner's own first argument is
-    ''' opened as a segment list at start, and the box that refuses it is answered.
+    ''' Shows a new main window, its update feed at FeedVersion; UpdateAnswer answers the update
+    ''' box. The runner's own first argument is opened as a segment list at start, and the box that
+    ''' refuses it is answered.
     ''' </summary>
-    Function ShowMain(Optional ByVal FeedVersion As String = "1.0.0") As frmMain
+    Function ShowMain(Optional ByVal FeedVersion As String = "1.0.0", Optional ByVal UpdateAnswer As String = Nothing) As frmMain
         SaveSetting("Movica", "Preferences", "UpdateFeed", WriteFeed(FeedVersion))
+        Answers.Clear()
+        Seen.Clear()
         ShowMain = New frmMain
+        If UpdateAnswer IsNot Nothing Then Answer(UpdateAnswer)
         Answer("OK")
         ShowMain.Show()
         Dim Form As frmMain = ShowMain

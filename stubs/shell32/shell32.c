@@ -47,38 +47,44 @@ static int move_file(const char *from, const char *to)
     return ok ? unlink(from) : (unlink(to), -1);
 }
 
-/* $XDG_DATA_HOME/Trash (else ~/.local/share/Trash): the file under files/, its origin under info/. */
+/* mkdir -p */
+static void make_dirs(char *path)
+{
+    char *p;
+
+    for (p = path + 1; *p; p++)
+        if (*p == '/') { *p = 0; mkdir(path, 0700); *p = '/'; }
+    mkdir(path, 0700);
+}
+
+/* $XDG_DATA_HOME/Trash (else ~/.local/share/Trash): the file under files/, where it was under info/. */
 static int trash(const char *path)
 {
-    char trash[PATH_MAX], full[PATH_MAX], name[PATH_MAX], target[PATH_MAX + 32], info[PATH_MAX + 48], copy[PATH_MAX], date[32];
-    const char *data = getenv("XDG_DATA_HOME");
+    char trash[PATH_MAX], full[PATH_MAX], copy[PATH_MAX], target[PATH_MAX + 300], info[PATH_MAX + 300], date[32];
+    const char *data = getenv("XDG_DATA_HOME"), *name;
     time_t now = time(NULL);
     FILE *f;
-    int n;
+    int n, fd;
 
     if (!realpath(path, full)) return -1;
     if (data && *data) snprintf(trash, sizeof trash, "%s/Trash", data);
     else snprintf(trash, sizeof trash, "%s/.local/share/Trash", getenv("HOME"));
     snprintf(target, sizeof target, "%s/files", trash);
-    mkdir(trash, 0700);
-    mkdir(target, 0700);
+    make_dirs(target);
     snprintf(info, sizeof info, "%s/info", trash);
-    mkdir(info, 0700);
+    make_dirs(info);
 
+    /* a name not yet in the trash: name, name.2, name.3, ... */
     strcpy(copy, full);
-    strcpy(name, basename(copy));
+    name = basename(copy);
     for (n = 1;; n++) {
-        int fd;
-        if (n == 1) snprintf(info, sizeof info, "%s/info/%s.trashinfo", trash, name);
-        else snprintf(info, sizeof info, "%s/info/%s.%d.trashinfo", trash, name, n);
-        if ((fd = open(info, O_WRONLY | O_CREAT | O_EXCL, 0600)) >= 0) { close(fd); break; }
+        snprintf(target, sizeof target, n == 1 ? "%s/files/%s" : "%s/files/%s.%d", trash, name, n);
+        snprintf(info, sizeof info, n == 1 ? "%s/info/%s.trashinfo" : "%s/info/%s.%d.trashinfo", trash, name, n);
+        if ((fd = open(info, O_WRONLY | O_CREAT | O_EXCL, 0600)) >= 0) break;
         if (errno != EEXIST) return -1;
     }
-    if (n == 1) snprintf(target, sizeof target, "%s/files/%s", trash, name);
-    else snprintf(target, sizeof target, "%s/files/%s.%d", trash, name, n);
-
     strftime(date, sizeof date, "%Y-%m-%dT%H:%M:%S", localtime(&now));
-    if (!(f = fopen(info, "w"))) return -1;
+    f = fdopen(fd, "w");
     fprintf(f, "[Trash Info]\nPath=%s\nDeletionDate=%s\n", full, date);
     fclose(f);
     if (move_file(full, target) == 0) return 0;
