@@ -3,13 +3,6 @@
 ''' </summary>
 Public Class EditTests
 
-    Private Shared Sub Mark(ByVal Form As frmMain, ByVal ParamArray Segments() As String)
-        Form.lvPositions.Items.Clear()
-        For Each Segment As String In Segments
-            Form.lvPositions.Items.Add(Segment.Split("-"c)(0)).SubItems.Add(Segment.Split("-"c)(1))
-        Next
-    End Sub
-
     <Theory, InlineData("mpg"), InlineData("wmv"), InlineData("avi")>
     Public Sub SaveWritesTheMarkedSegmentsOrAllButThem(ByVal Ext As String)
         Dim Folder As String = NewFolder()

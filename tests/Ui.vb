@@ -57,10 +57,14 @@ Friend Module Ui
 
     ''' <summary>
     ''' Shows a new main window, its update feed at FeedVersion; UpdateAnswer answers the update
-    ''' box. The runner's own first argument is opened as a segment list at start, and the box that
-    ''' refuses it is answered.
+    ''' box. Fresh starts it without the settings of earlier windows. The runner's own first
+    ''' argument is opened as a segment list at start, and the box that refuses it is answered.
     ''' </summary>
-    Function ShowMain(Optional ByVal FeedVersion As String = "1.0.0", Optional ByVal UpdateAnswer As String = Nothing) As frmMain
+    Function ShowMain(Optional ByVal FeedVersion As String = "1.0.0", Optional ByVal UpdateAnswer As String = Nothing, Optional ByVal Fresh As Boolean = True) As frmMain
+        If Fresh Then
+            SaveSetting("Movica", "View", "SelectedTab", "")
+            DeleteSetting("Movica")
+        End If
         SaveSetting("Movica", "Preferences", "UpdateFeed", WriteFeed(FeedVersion))
         Answers.Clear()
         Seen.Clear()
@@ -78,7 +82,17 @@ Friend Module Ui
     Sub OpenClip(ByVal Form As frmMain, ByVal File As String)
         Answer("Open", File)
         Form.mnuOpen.PerformClick()
-        WaitFor(Function() Form.statMain.Text = "Media file opened")
+        WaitFor(Function() Form.mPlayer.openState = WMPLib.WMPOpenState.wmposMediaOpen)
+    End Sub
+
+    ''' <summary>
+    ''' Segments, such as "00:01.000-00:02.000", as the list of marks.
+    ''' </summary>
+    Sub Mark(ByVal Form As frmMain, ByVal ParamArray Segments() As String)
+        Form.lvPositions.Items.Clear()
+        For Each Segment As String In Segments
+            Form.lvPositions.Items.Add(Segment.Split("-"c)(0)).SubItems.Add(Segment.Split("-"c)(1))
+        Next
     End Sub
 
     ''' <summary>

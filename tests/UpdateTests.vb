@@ -1,0 +1,39 @@
+Public Class UpdateTests
+
+    <Fact>
+    Public Sub AboutShowsTheNameAndVersion()
+        Dim Form As frmMain = ShowMain()
+        Answer("OK")
+        Form.MenuItem6.PerformClick()
+        Assert.Contains("Movica" & vbCrLf & "Version 1.0.0", Seen.Last())
+        Form.Close()
+    End Sub
+
+    <Theory>
+    <InlineData("9.0", "Close", "Notes of 9.0 | A newer version (9.0) is available")>
+    <InlineData("1.0.0", "Close", "You have the latest version")>
+    <InlineData("0.9", "Close", "You have the latest version")>
+    <InlineData("soon", "OK", "Cannot check right now.")>
+    Public Sub CheckForUpdateTellsWhatTheFeedHolds(ByVal Version As String, ByVal Button As String, ByVal Told As String)
+        Dim Form As frmMain = ShowMain()
+        SaveSetting("Movica", "Preferences", "UpdateFeed", WriteFeed(Version))
+        Answer(Button)
+        Form.mnuCheckUpdate.PerformClick()
+        Assert.Contains(Told, Seen.Last())
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TheCheckAtStartShowsANewerVersionUntilItIsSkipped()
+        Dim Form As frmMain = ShowMain("9.0", "Skip this version")
+        Assert.Contains("A newer version (9.0) is available", Seen(0))
+        Form.Close()
+        Form = ShowMain("9.0", Fresh:=False)
+        Assert.Equal(1, Seen.Count)
+        Form.Close()
+        Form = ShowMain("9.1", "Close", Fresh:=False)
+        Assert.Contains("A newer version (9.1) is available", Seen(0))
+        Form.Close()
+    End Sub
+
+End Class
