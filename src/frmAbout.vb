@@ -70,7 +70,7 @@ Public Class frmAbout
         lMessage.Text = Message
         tNotes.Text = Notes
         tNotes.Visible = Len(Notes) > 0
-        ClientSize = New Size(360, If(tNotes.Visible, 240, 90))
+        ClientSize = New Size(360, If(Len(Notes) > 0, 240, 90))
         CancelButton = Buttons(0)
         Return ShowDialog()
     End Function

@@ -47,7 +47,7 @@ Public Class ucMPcontrols
         tVolume.Maximum = 100
         tVolume.TickStyle = TickStyle.None
         lTime.Dock = DockStyle.Right
-        lTime.Width = 120
+        lTime.Width = 160
         lTime.TextAlign = ContentAlignment.MiddleCenter
         Controls.AddRange(New Control() {tPosition, lTime, tVolume, tbButtons})
         Height = 76
