@@ -82,8 +82,9 @@ Public MustInherit Class AbstractMediaHandler
     End Function
 
     ''' <summary>
-    ''' Writes the segments of the input, Start to Finish, one after another into OutFile. The
-    ''' caller hands over the parts to keep in either mode.
+    ''' Writes the segments of the input, Start to Finish, one after another into OutFile: copied
+    ''' from the key frame at or before each Start, or with FrameAccurate encoded again from Start
+    ''' exactly. The caller hands over the parts to keep in either mode.
     ''' </summary>
     Public Function Save(ByVal OutFile As String, ByVal Segments() As Segment, ByVal SaveMode As Mode) As Boolean
         If Not Me("FrameAccurate") Then Return Concat(Array.ConvertAll(Segments, Function(S) Piece(S.Start, S.Finish)), OutFile)
@@ -191,11 +192,9 @@ Public MustInherit Class AbstractMediaHandler
     End Sub
 
     ''' <summary>
-    ''' Writes Length seconds of the input from Start into OutFile: copied from the key frame at
-    ''' or before Start, or with FrameAccurate encoded again from Start exactly.
+    ''' Encodes Length seconds of the input from Start, exactly, into OutFile.
     ''' </summary>
     Private Function Cut(ByVal Start As Double, ByVal Length As Double, ByVal OutFile As String) As Boolean
-        If Not Me("FrameAccurate") Then Return Concat(New String() {Piece(Start, Start + Length)}, OutFile)
         Return Ffmpeg("-ss " & Num(Start) & " -i " & Quote(mInputFile) & " -t " & Num(Length) & " " & mCodecs & " " & Quote(OutFile))
     End Function
 

@@ -58,6 +58,9 @@ Public Class PlayerTests
         Key(Form, Keys.Down Or Keys.Control)
         Assert.Equal(1, Player.settings.rate)
 
+        Form.mnuFullscreen.PerformClick()
+        Assert.True(Player.fullScreen)
+        Player.fullScreen = False
         Key(Form, Keys.Enter Or Keys.Alt)
         Assert.True(Player.fullScreen)
         Form.Close()

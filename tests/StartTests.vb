@@ -39,19 +39,10 @@ Public Class StartTests
         Dim Start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Editor.exe") & """ """ & List & """")
         Start.UseShellExecute = False
         Using Editor As Process = Process.Start(Start)
-            WaitFor(Function() Windows().Contains("""Movica - [clip.mpg : trip]"""))
+            WaitFor(Function() Output("xwininfo", "-root -tree").Contains("""Movica - [clip.mpg : trip]"""))
             Editor.Kill()
         End Using
     End Sub
-
-    Private Shared Function Windows() As String
-        Dim Tree As New ProcessStartInfo("xwininfo", "-root -tree")
-        Tree.UseShellExecute = False
-        Tree.RedirectStandardOutput = True
-        Using P As Process = Process.Start(Tree)
-            Return P.StandardOutput.ReadToEnd()
-        End Using
-    End Function
 
     <Fact>
     Public Sub ClosingKeepsTheViewAndChoicesForTheNextStart()
@@ -131,12 +122,7 @@ Public Class StartTests
         Form.mnuHelp.PerformClick()
         Assert.Equal(1, Seen.Count)
         Form.Close()
-        Dim List As New ProcessStartInfo("enum_chmLib", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Movica.chm"))
-        List.UseShellExecute = False
-        List.RedirectStandardOutput = True
-        Using P As Process = Process.Start(List)
-            Assert.Contains("/index.html", P.StandardOutput.ReadToEnd())
-        End Using
+        Assert.Contains("/index.html", Output("enum_chmLib", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Movica.chm")))
     End Sub
 
 End Class

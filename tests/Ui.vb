@@ -32,15 +32,22 @@ Friend Module Ui
     End Function
 
     ''' <summary>
-    ''' What ffprobe reads of a file's first video stream, such as "stream=width".
+    ''' What a program writes to its standard output.
     ''' </summary>
-    Function Probe(ByVal File As String, ByVal Entry As String) As String
-        Dim Start As New ProcessStartInfo("ffprobe", "-v quiet -count_frames -select_streams v:0 -show_entries " & Entry & " -of csv=p=0 """ & File & """")
+    Function Output(ByVal Program As String, ByVal Arguments As String) As String
+        Dim Start As New ProcessStartInfo(Program, Arguments)
         Start.UseShellExecute = False
         Start.RedirectStandardOutput = True
         Using P As Process = Process.Start(Start)
             Return P.StandardOutput.ReadToEnd().Trim()
         End Using
+    End Function
+
+    ''' <summary>
+    ''' What ffprobe reads of a file's first video stream, such as "stream=width".
+    ''' </summary>
+    Function Probe(ByVal File As String, ByVal Entry As String) As String
+        Return Output("ffprobe", "-v quiet -count_frames -select_streams v:0 -show_entries " & Entry & " -of csv=p=0 """ & File & """")
     End Function
 
     ''' <summary>
