@@ -87,7 +87,12 @@ Public MustInherit Class AbstractMediaHandler
     ''' exactly. The caller hands over the parts to keep in either mode.
     ''' </summary>
     Public Function Save(ByVal OutFile As String, ByVal Segments() As Segment, ByVal SaveMode As Mode) As Boolean
-        If Not Me("FrameAccurate") Then Return Concat(Array.ConvertAll(Segments, Function(S) Piece(S.Start, S.Finish)), OutFile)
+        If Not Me("FrameAccurate") Then
+            ' A concat list's in and out points are in the input's own time, which begins at its
+            ' start time (not 0 in an MPEG file).
+            Dim Offset As Double = Val(Probe("-show_entries format=start_time", mInputFile))
+            Return Concat(Array.ConvertAll(Segments, Function(S) Entry(mInputFile) & vbLf & "inpoint " & Num(S.Start + Offset) & vbLf & "outpoint " & Num(S.Finish + Offset)), OutFile)
+        End If
 
         Dim Parts(UBound(Segments)) As String
         Save = True
@@ -210,15 +215,6 @@ Public MustInherit Class AbstractMediaHandler
 
     Private Shared Function Entry(ByVal File As String) As String
         Return "file '" & Path.GetFullPath(File).Replace("'", "'\''") & "'"
-    End Function
-
-    ''' <summary>
-    ''' The input from Start to Finish, as a concat list takes it: in the input's own time, which
-    ''' begins at its start time (not 0 in an MPEG file).
-    ''' </summary>
-    Private Function Piece(ByVal Start As Double, ByVal Finish As Double) As String
-        Dim Offset As Double = Val(Probe("-show_entries format=start_time", mInputFile))
-        Return Entry(mInputFile) & vbLf & "inpoint " & Num(Start + Offset) & vbLf & "outpoint " & Num(Finish + Offset)
     End Function
 
     Private Function Ffmpeg(ByVal Arguments As String) As Boolean
