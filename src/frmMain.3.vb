@@ -234,6 +234,8 @@ Partial Public Class frmMain
         If lvPositions.Items.Count = 0 Then
             Return Nothing
         End If
+        ' An open last row counts as ended at the movie's length, as File > Save ends it.
+        FinishTheList()
 
         Dim Segments(lvPositions.Items.Count - 1) As Segment
         Dim i As Integer
@@ -390,13 +392,14 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
+        FinishTheList()
         With Me.lvPositions.SelectedItems
 
             If .Count = 0 Then
                 Exit Sub
             End If
 
-            ' Only the selected rows are played, and each of them must already have an end
+            ' Only the selected rows are played; FinishTheList has given the last row its end
             ' sub-item.
             ReDim mPlaySegments(.Count - 1)
             For i = 0 To .Count - 1

@@ -116,6 +116,17 @@ Public Class PlayerTests
     End Sub
 
     <Fact>
+    Public Sub PlayingAnOpenLastRowEndsItAtTheMoviesLength()
+        Dim Form As frmMain = ShowMain()
+        OpenClip(Form, MakeClip(NewFolder(), "clip.mpg", 4))
+        Form.lvPositions.Items(0).Selected = True
+        Click(Form.cPlaySelected)
+        Assert.Equal("0-" & Form.statDur.Text, Rows(Form.lvPositions))
+        Assert.Equal(WMPPlayState.wmppsPlaying, Form.mPlayer.playState)
+        Form.Close()
+    End Sub
+
+    <Fact>
     Public Sub StoppingClosesTheOpenLastRowAtTheEnd()
         Dim Form As frmMain = ShowMain()
         OpenClip(Form, MakeClip(NewFolder(), "clip.mpg", 2))

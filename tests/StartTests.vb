@@ -44,6 +44,23 @@ Public Class StartTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The row that opening starts has no end yet: the list is saved with it ended at the movie's length.
+    ''' </summary>
+    <Fact>
+    Public Sub AnOpenLastRowIsSavedEndedAtTheMoviesLength()
+        Dim Folder As String = NewFolder()
+        Dim List As String = Path.Combine(Folder, "open.MoviClip")
+        Dim Form As frmMain = ShowMain()
+        OpenClip(Form, MakeClip(Folder, "clip.mpg", 4))
+        Answer("Save", List)
+        Click(Form.cSaveMask)
+        Answer("Open", List)
+        Click(Form.cOpenMask)
+        Assert.Equal("00:00.000-" & Form.statDur.Text, Rows(Form.lvPositions))
+        Form.Close()
+    End Sub
+
     <Fact>
     Public Sub ClosingKeepsTheViewAndChoicesForTheNextStart()
         Dim Form As frmMain = ShowMain()
