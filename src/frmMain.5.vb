@@ -403,11 +403,11 @@ Partial Public Class frmMain
                 ActualFile = loadMedia.FileName
             Else
                 Dim NewFileName As String    'new file name incorporating the new location
-                NewFileName = fInfo.DirectoryName & "\"
-                ' If the movie is not at the saved path, the name after the last backslash is
+                NewFileName = fInfo.DirectoryName & Path.DirectorySeparatorChar
+                ' If the movie is not at the saved path, the name after the last "\" or "/" is
                 ' looked for in the MoviClip's folder. For "C:\Movies\a.wmv", InStrRev gives
-                ' 10, and Substring(10) gives "a.wmv".
-                NewFileName = NewFileName & loadMedia.FileName.Substring(InStrRev(loadMedia.FileName, "\"))
+                ' 10, and Substring(10) gives "a.wmv"; "/x/a.wmv" gives 3 and "a.wmv".
+                NewFileName = NewFileName & loadMedia.FileName.Substring(Math.Max(InStrRev(loadMedia.FileName, "\"), InStrRev(loadMedia.FileName, "/")))
                 If File.Exists(NewFileName) = True Then
                     ActualFile = NewFileName
                 Else

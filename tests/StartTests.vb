@@ -61,6 +61,30 @@ Public Class StartTests
         Form.Close()
     End Sub
 
+    ''' <summary>
+    ''' A list saved here names its movie with "/": moved together, the movie is found beside the list.
+    ''' </summary>
+    <Fact>
+    Public Sub AListMovedWithItsMovieFindsItBesideIt()
+        Dim Folder As String = NewFolder()
+        Dim Moved As String = NewFolder()
+        Dim Form As frmMain = ShowMain()
+        OpenClip(Form, MakeClip(Folder, "clip.mpg", 4))
+        Mark(Form, "00:01.000-00:02.000")
+        Answer("Save", Path.Combine(Folder, "trip.MoviClip"))
+        Click(Form.cSaveMask)
+        For Each Name As String In {"clip.mpg", "trip.MoviClip"}
+            File.Move(Path.Combine(Folder, Name), Path.Combine(Moved, Name))
+        Next
+        Answer("Open", Path.Combine(Moved, "trip.MoviClip"))
+        ' Answers the box that says the movie can't be found, should it come.
+        Answer("OK")
+        Click(Form.cOpenMask)
+        Assert.Equal(Path.Combine(Moved, "clip.mpg"), Form.mPlayer.URL)
+        Assert.Equal("Movica - [clip.mpg : trip]", Form.Text)
+        Form.Close()
+    End Sub
+
     <Fact>
     Public Sub ClosingKeepsTheViewAndChoicesForTheNextStart()
         Dim Form As frmMain = ShowMain()
