@@ -392,15 +392,15 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        FinishTheList()
         With Me.lvPositions.SelectedItems
 
             If .Count = 0 Then
                 Exit Sub
             End If
 
-            ' Only the selected rows are played; FinishTheList has given the last row its end
+            ' Only the selected rows are played; FinishTheList gives the last row its end
             ' sub-item.
+            FinishTheList()
             ReDim mPlaySegments(.Count - 1)
             For i = 0 To .Count - 1
                 mPlaySegments(i) = New Segment
