@@ -95,7 +95,7 @@ Public Class ucMPcontrols
     End Sub
 
     Private Sub mFollow_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mFollow.Tick
-        If Player IsNot Nothing Then RefreshPositions()
+        RefreshPositions()
     End Sub
 
     Private Sub tbButtons_ButtonClick(ByVal sender As Object, ByVal e As ToolBarButtonClickEventArgs) Handles tbButtons.ButtonClick
