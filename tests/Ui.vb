@@ -32,12 +32,13 @@ Friend Module Ui
     End Function
 
     ''' <summary>
-    ''' What a program writes to its standard output.
+    ''' What a program writes to its standard output; what it complains of, such as xwininfo of a window that closed as it read, stays out of the log.
     ''' </summary>
     Function Output(ByVal Program As String, ByVal Arguments As String) As String
         Dim Start As New ProcessStartInfo(Program, Arguments)
         Start.UseShellExecute = False
         Start.RedirectStandardOutput = True
+        Start.RedirectStandardError = True
         Using P As Process = Process.Start(Start)
             Return P.StandardOutput.ReadToEnd().Trim()
         End Using
