@@ -366,6 +366,8 @@ Partial Public Class frmMain
 
         ReDim mPlaySegments(0)
         mPlaySegments = GetSegmentArray(AbstractMediaHandler.Mode.DeleteSelected)
+        ' Marks that cover the whole movie leave no unmarked part to play.
+        If mPlaySegments.Length = 0 Then Exit Sub
         PlaySelectedSegments()
     End Sub
 

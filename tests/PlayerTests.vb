@@ -123,6 +123,9 @@ Public Class PlayerTests
         Click(Form.cPlaySelected)
         Assert.Equal("0-" & Form.statDur.Text, Rows(Form.lvPositions))
         Assert.Equal(WMPPlayState.wmppsPlaying, Form.mPlayer.playState)
+        ' The row now covers the whole movie: no unmarked part is left to play.
+        Click(Form.cPlayNotSelected)
+        Assert.Equal(WMPPlayState.wmppsPaused, Form.mPlayer.playState)
         Form.Close()
     End Sub
 
