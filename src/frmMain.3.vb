@@ -21,11 +21,14 @@ Partial Public Class frmMain
         MPcontrols.Player = mPlayer
         MPcontrols.Volume = mPlayer.settings.volume
 
+        ' The settings are read first, so that closing for an update saves them as they were. The
+        ' window closes once Load is over, as Mono fails on one closed within it.
+        LoadSettings()
         If Main.CheckUpdate(True) Then
-            Close()
+            BeginInvoke(New MethodInvoker(AddressOf Close))
+            Exit Sub
         End If
 
-        LoadSettings()
         ' Element 0 is the program path, so element 1 is the first argument, such as a file opened
         ' with the program. Errors loading it are swallowed.
         Dim foo() As String = Environment.GetCommandLineArgs()

@@ -36,4 +36,25 @@ Public Class UpdateTests
         Form.Close()
     End Sub
 
+    ''' <summary>
+    ''' Getting the newer version at start closes the editor, and the saved settings stay as they were.
+    ''' </summary>
+    <Fact>
+    Public Sub GettingTheNewerVersionAtStartClosesTheEditorAndKeepsTheSettings()
+        ShowMain().Close()
+        Seen.Clear()
+        SaveSetting("Movica", "Joining", "AutoDetect", "True")
+        SaveSetting("Movica", "Preferences", "UpdateFeed", WriteFeed("9.0"))
+        Dim Form As New frmMain
+        Answer("Get it")
+        ' Answers the box that says the feed's folder can't be shown, and the one that refuses the
+        ' runner's argument, should they come.
+        Answer("OK")
+        Answer("OK")
+        Form.Show()
+        WaitFor(Function() Form.IsDisposed)
+        Assert.Equal("True", GetSetting("Movica", "Joining", "AutoDetect"))
+        Assert.DoesNotContain(Seen, Function(Box) Box.Contains("MoviClip"))
+    End Sub
+
 End Class
