@@ -375,7 +375,7 @@ Partial Public Class frmMain
         Try
             fInfo = New FileInfo(File2Open)
 
-            MaskFile = New FileStream(File2Open, FileMode.Open)
+            MaskFile = New FileStream(File2Open, FileMode.Open, FileAccess.Read)
 
             ' Any read or parse failure shows one message and leaves the current list and
             ' player unchanged.

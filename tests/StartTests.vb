@@ -29,7 +29,12 @@ Public Class StartTests
 
         Form = ShowMain()
         Answer("Open", List)
-        Click(Form.cOpenMask)
+        ' Another program holds the list open for reading only: opening it only reads it. Answers
+        ' the box that says it can't be read, should it come.
+        Answer("OK")
+        Using Reader As New FileStream(List, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Click(Form.cOpenMask)
+        End Using
         Assert.Equal("00:01.000-00:02.000 00:03.000-00:03.500", Rows(Form.lvPositions))
         Assert.True(Form.cLoop.Pushed)
         WaitFor(Function() Form.mPlayer.Ctlcontrols.currentPosition >= 3)
