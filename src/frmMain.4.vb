@@ -233,7 +233,7 @@ Partial Public Class frmMain
             crt = Asc(sName.Chars(iChar))
             If crt < 58 AndAlso crt > 47 Then ischife = True
             If ischife = True AndAlso ((crt > 57) Or (crt < 48)) Then
-                sName = sName.Remove(iChar, sName.Length - iChar)
+                sName = sName.Remove(iChar + 1, sName.Length - iChar - 1)
                 Exit For
             End If
         Next

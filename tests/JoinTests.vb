@@ -8,7 +8,7 @@ Public Class JoinTests
     Public Sub TheListIsBuiltAndOrdered()
         Dim Folder As String = NewFolder()
         Dim Parts() As String = Enumerable.Range(1, 3).Select(Function(I) MakeClip(Folder, "part" & I & ".mpg", 1)).ToArray()
-        MakeClip(Folder, "other.mpg", 1)
+        MakeClip(Folder, "parade.mpg", 1)
         MakeClip(Folder, "part4.wmv", 1)
         Dim Form As frmMain = ShowMain()
         Form.mainTabs.SelectedTab = Form.tabJoin
