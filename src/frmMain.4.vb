@@ -440,12 +440,12 @@ Partial Public Class frmMain
         Dim lvMOuse As ListViewItem
 
         lvMOuse = lvPositions.SelectedItems(0)
-        'in case the user did not specify end point, there is nothing to store
-        If lvMOuse.SubItems.Count = 1 Then Exit Sub
-
         'store start and end seconds for later use
         'gotta be careful with the order
         mSelStrt = MinToSec(lvMOuse.Text)
+        'in case the user did not specify end point, there is no end to store
+        If lvMOuse.SubItems.Count = 1 Then Exit Sub
+
         mSelStop = MinToSec(lvMOuse.SubItems(1).Text)
 
         lvMOuse = Nothing
