@@ -280,7 +280,7 @@ Partial Public Class frmMain
             mAllowListIndexChange = True
             Select Case e.KeyCode
                 Case Keys.Delete
-                    DeleteSelected()
+                    DeleteSelected(iCtrl)
                 Case Keys.F11
                     MoveItemsUp(iCtrl)
                 Case Keys.F12
@@ -493,7 +493,7 @@ Partial Public Class frmMain
 
     Private Sub MenuItem10_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem10.Click
         If lvPositions.SelectedItems.Count = 0 Then Exit Sub
-        DeleteSelected()
+        DeleteSelected(lvPositions)
     End Sub
     '----
 
@@ -505,10 +505,10 @@ Partial Public Class frmMain
 
 
     '----
-    Private Overloads Sub DeleteSelected()
+    Private Overloads Sub DeleteSelected(ByVal lvControl As ListView)
         Dim itm As ListViewItem
 
-        With lvPositions
+        With lvControl
             For Each itm In .SelectedItems
                 .Items.Remove(itm)
             Next
@@ -519,6 +519,7 @@ Partial Public Class frmMain
         Dim i As Integer
 
         With lvPositions
+            If .SelectedItems.Count = 0 Then Exit Sub
             ReDim mItems(.SelectedItems.Count - 1)
             For i = 0 To .SelectedItems.Count - 1
                 mItems(i) = .SelectedItems(i)

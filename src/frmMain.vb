@@ -16,7 +16,7 @@ Partial Public Class frmMain
 	''' An array declared without bounds stays Nothing until it is assigned, so it must be checked
 	''' before reading its Length.
 	''' </summary>
-	Private mItems() As ListViewItem
+	Private mItems(0) As ListViewItem
 	Private mFFwd As Boolean
 	Private mFRev As Boolean
 	''' <summary>

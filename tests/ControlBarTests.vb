@@ -99,6 +99,9 @@ Public Class ControlBarTests
     <Fact>
     Public Sub SegmentRowsAreCopiedPastedDeletedAndMoved()
         Dim Form As frmMain = ShowMain()
+        ' Before any file is open, the segment menu opens with nothing to paste.
+        Invoke(Form.SegMenu, "OnPopup", EventArgs.Empty)
+        Assert.False(Form.MenuItem11.Enabled)
         OpenClip(Form, MakeClip(NewFolder(), "clip.mpg", 10))
         Dim List As ListView = Form.lvPositions
         List.Items.Clear()
@@ -127,6 +130,20 @@ Public Class ControlBarTests
         Assert.Equal("00:01.000-00:01.500 00:01.000-00:01.500 00:02.000-00:02.500 00:02.000-00:02.500", Rows(List))
         Key(List, Keys.Delete, "OnKeyDown")
         Assert.Equal("00:01.000-00:01.500 00:02.000-00:02.500 00:02.000-00:02.500", Rows(List))
+
+        ' Keys in the join tab's file list: Ctrl+C with no segment selected keeps what was copied,
+        ' and Delete removes the selected file, not the selected segment.
+        Form.mainTabs.SelectedTab = Form.tabJoin
+        Form.lvFiles.Items.Add("a.mpg")
+        Form.lvFiles.Items.Add("b.mpg").Selected = True
+        List.SelectedItems.Clear()
+        Key(Form.lvFiles, Keys.C Or Keys.Control)
+        Form.MenuItem11.PerformClick()
+        Assert.Equal(4, List.Items.Count)
+        List.Items(0).Selected = True
+        Key(Form.lvFiles, Keys.Delete)
+        Assert.Equal("a.mpg", Rows(Form.lvFiles))
+        Assert.Equal(4, List.Items.Count)
         Form.Close()
     End Sub
 
