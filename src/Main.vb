@@ -29,10 +29,10 @@ Module Main
             mVer = xD.SelectSingleNode("XML_DIZ_INFO/Program_Info/Program_Version").InnerText
             mNotes = xD.SelectSingleNode("XML_DIZ_INFO/Program_Info/Program_Change_Info").InnerText
 
-            If Len(mVer) = 0 Then Exit Function
+            If Len(mVer) = 0 AndAlso AutoCheck Then Exit Function
 
-            ' Version text that is not in dotted numeric form throws, as does a missing node.
-            ' Both end in the "Cannot check" message.
+            ' Version text that is not in dotted numeric form throws, as do a missing node and, on
+            ' a manual check, an empty version. All end in the "Cannot check" message.
             Dim FoundVer As New Version(mVer)
             Dim CurrentVer As New Version(Application.ProductVersion)
 

@@ -81,9 +81,12 @@ Partial Public Class frmMain
         SaveSetting("Movica", "Joining", "AutoDelete", Me.chkDel.Checked.ToString)
         SaveSetting("Movica", "Advanced", "ClearTrace", Me.chkClearTrace.Checked.ToString)
         SaveSetting("Movica", "Player", "Mute", Me.MPcontrols.cMute.Pushed.ToString)
-        ' The dialog view is written only when the box is unchecked.
+        ' The dialog view is written as "Default" when the box is unchecked, the one value
+        ' LoadSettings acts on.
         If chkDialogView.Checked = False Then
             SaveSetting("Movica", "View", "DialogView", "Default")
+        Else
+            SaveSetting("Movica", "View", "DialogView", "Thumbnails")
         End If
         ' The enum name written here, e.g. "Maximized", is the text LoadSettings tests for.
         SaveSetting("Movica", "View", "WindowState", Me.WindowState.ToString)

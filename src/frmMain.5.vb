@@ -420,6 +420,7 @@ Partial Public Class frmMain
             End If
         Catch tEx As Exception
             ' A failure during the lookup returns before the list or the player is touched.
+            MsgBox("Error in reading the MoviClip")
             Exit Sub
         End Try
 
