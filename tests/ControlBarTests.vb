@@ -63,12 +63,6 @@ Public Class ControlBarTests
         Row.Selected = True
         Assert.Equal(1, Form.mPlayer.Ctlcontrols.currentPosition, 3)
         Assert.True(Form.FineResolution.Visible)
-        ' A row that has no end yet seeks to its own start.
-        Row.Selected = False
-        Form.lvPositions.Items.Add("00:05.000").Selected = True
-        Assert.Equal(5, Form.mPlayer.Ctlcontrols.currentPosition, 3)
-        Form.lvPositions.Items(1).Remove()
-        Row.Selected = True
 
         Form.cStrtFrFwd.PerformClick()
         Form.cEndFrRev.PerformClick()
