@@ -13,8 +13,8 @@ Partial Public Class frmMain
 	Private mSelStrt As Double
 	Private mSelStop As Double
 	''' <summary>
-	''' An array declared without bounds stays Nothing until it is assigned, so it must be checked
-	''' before reading its Length.
+	''' The copied segment rows. Its one slot stays Nothing until rows are copied, which is how
+	''' the segment menu and paste tell that there is nothing to paste.
 	''' </summary>
 	Private mItems(0) As ListViewItem
 	Private mFFwd As Boolean
