@@ -31,10 +31,10 @@ Partial Public Class frmMain
 
         ' Element 0 is the program path, so element 1 is the first argument, such as a file opened
         ' with the program. Errors loading it are swallowed.
-        Dim foo() As String = Environment.GetCommandLineArgs()
-        If foo.Length > 1 Then
+        Dim Args() As String = Environment.GetCommandLineArgs()
+        If Args.Length > 1 Then
             Try
-                LoadMask(foo(1))
+                LoadMask(Args(1))
             Catch ex As Exception
 
             End Try
@@ -195,18 +195,18 @@ Partial Public Class frmMain
         Me.dlgSaveFile.Filter = mHandler.Extension(True) & " |*" & mHandler.Extension(False)
 
         If Me.dlgSaveFile.ShowDialog = Windows.Forms.DialogResult.OK Then
-            Dim tmp As String
+            Dim OutFile As String
             Dim NewDir As String
 
-            tmp = Me.dlgSaveFile.FileName
+            OutFile = Me.dlgSaveFile.FileName
             ' Only an exact string match with the input path is refused.
-            If tmp = mHandler.InputFile Then
+            If OutFile = mHandler.InputFile Then
                 MsgBox("Output cannot be the same as the input file")
                 Exit Sub
             End If
 
             AboveDir = System.AppDomain.CurrentDomain.BaseDirectory()
-            If Len(tmp) > 0 Then
+            If Len(OutFile) > 0 Then
                 Me.mainTabs.SelectedTab = Me.tabTrace
                 Me.statMain.Text = "Saving output..."
 
@@ -219,7 +219,7 @@ Partial Public Class frmMain
                     s = GetSegmentArray(Mode)
                     ' The segment array already holds the parts to keep in either mode, so the
                     ' handler is always asked to save them as selected.
-                    If mHandler.Save(tmp, s, AbstractMediaHandler.Mode.SaveSelected) Then
+                    If mHandler.Save(OutFile, s, AbstractMediaHandler.Mode.SaveSelected) Then
                         UpdateRTF("Success !!" & vbNewLine & vbNewLine, MessageType.Success)
                         ShowProcessStat(MessageType.Success)
                     Else
@@ -245,30 +245,30 @@ Partial Public Class frmMain
 
         Dim Segments(lvPositions.Items.Count - 1) As Segment
         Dim i As Integer
-        Dim [iF] As Integer
+        Dim iOffset As Integer
 
         ' For DeleteSelected the marked list is turned into the gaps between marks. Example with a
         ' 60 s file and marks 5–10 and 20–30: the result is 0–5, 10–20 and 30–60.
         Select Case Mode
             Case AbstractMediaHandler.Mode.DeleteSelected
-                [iF] = 1
+                iOffset = 1
                 ' A leading gap exists only when the first mark starts after 0. Then the array
-                ' grows by one slot and iF becomes 0, so loop slot i maps to index i. Otherwise iF
-                ' stays 1 and slot i maps to index i-1.
+                ' grows by one slot and iOffset becomes 0, so loop slot i maps to index i. Otherwise
+                ' iOffset stays 1 and slot i maps to index i-1.
                 If MinToSec(Me.lvPositions.Items(0).Text) > 0 Then
                     ReDim Segments(lvPositions.Items.Count)
                     Segments(0) = New Segment
                     Segments(0).Start = 0
                     Segments(0).Finish = MinToSec(Me.lvPositions.Items(0).Text)
-                    [iF] = 0
+                    iOffset = 0
                 End If
 
                 ' Each gap runs from the end of the previous mark to the start of this one. With
                 ' only one mark the loop does not run and i is left at 1.
                 For i = 1 To lvPositions.Items.Count - 1
-                    Segments(i - [iF]) = New Segment
-                    Segments(i - [iF]).Start = MinToSec(Me.lvPositions.Items(i - 1).SubItems(1).Text)
-                    Segments(i - [iF]).Finish = MinToSec(Me.lvPositions.Items(i).Text)
+                    Segments(i - iOffset) = New Segment
+                    Segments(i - iOffset).Start = MinToSec(Me.lvPositions.Items(i - 1).SubItems(1).Text)
+                    Segments(i - iOffset).Finish = MinToSec(Me.lvPositions.Items(i).Text)
                 Next
 
                 ' After the loop i equals Items.Count, so Items(i - 1) is the last mark. The
@@ -276,11 +276,11 @@ Partial Public Class frmMain
                 ' duration as SecToMin formats it, which is the text FinishTheList writes. Here
                 ' the unused last slot is cut off.
                 If Me.lvPositions.Items(i - 1).SubItems(1).Text = SecToMin(Math.Round(Me.mPlayer.currentMedia.duration, 3)) Then
-                    ReDim Preserve Segments(i - [iF] - 1)
+                    ReDim Preserve Segments(i - iOffset - 1)
                 Else
-                    Segments(i - [iF]) = New Segment
-                    Segments(i - [iF]).Start = MinToSec(Me.lvPositions.Items(i - 1).SubItems(1).Text)
-                    Segments(i - [iF]).Finish = Math.Round(Me.mPlayer.currentMedia.duration, 3)
+                    Segments(i - iOffset) = New Segment
+                    Segments(i - iOffset).Start = MinToSec(Me.lvPositions.Items(i - 1).SubItems(1).Text)
+                    Segments(i - iOffset).Finish = Math.Round(Me.mPlayer.currentMedia.duration, 3)
                 End If
 
             Case AbstractMediaHandler.Mode.SaveSelected
@@ -826,7 +826,7 @@ Partial Public Class frmMain
         End With
     End Sub
 
-    Private Sub Player_MediaError(ByVal sender As Object, ByVal e As _WMPOCXEvents_MediaErrorEvent) Handles mPlayer.MediaError
+    Private Sub mPlayer_MediaError(ByVal sender As Object, ByVal e As _WMPOCXEvents_MediaErrorEvent) Handles mPlayer.MediaError
         Dim pMediaObject As WMPLib.IWMPMedia2
         Dim pErrorItem As WMPLib.IWMPErrorItem
         Dim desc As String

@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Sub ToolBar1_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles tbJoin.ButtonClick
+    Private Sub tbJoin_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles tbJoin.ButtonClick
         Dim i As Integer, ii As Integer
         Dim iArr() As String
         Dim ipath As String
@@ -217,8 +217,8 @@ Partial Public Class frmMain
         Dim iFound As Integer
         Dim fType As MediaTypes.Format
         Dim fCurr As System.IO.FileInfo
-        Dim sExt() As System.IO.FileInfo
-        Dim ischife As Boolean
+        Dim fMatches() As System.IO.FileInfo
+        Dim DigitFound As Boolean
         Dim sReturn() As String
 
         dInfo = fInfo.Directory
@@ -231,22 +231,22 @@ Partial Public Class frmMain
         'strip the trailing number (0-9 characters) from the name
         For iChar = sName.Length - 1 To 0 Step -1
             crt = Asc(sName.Chars(iChar))
-            If crt < 58 AndAlso crt > 47 Then ischife = True
-            If ischife = True AndAlso ((crt > 57) Or (crt < 48)) Then
+            If crt < 58 AndAlso crt > 47 Then DigitFound = True
+            If DigitFound = True AndAlso ((crt > 57) Or (crt < 48)) Then
                 sName = sName.Remove(iChar + 1, sName.Length - iChar - 1)
                 Exit For
             End If
         Next
         'get all files in the folder which have the same start as the specified file
-        sExt = dInfo.GetFiles(sName & "*")
+        fMatches = dInfo.GetFiles(sName & "*")
 
         fType = mTypes.FindFormat(fInfo.Extension)
 
-        If sExt.Length > 1 Then 'there are other files, for sure :(
+        If fMatches.Length > 1 Then 'there are other files, for sure :(
             ' There is room for every match except the file itself, which the pattern always
             ' matches too.
-            ReDim sReturn(sExt.Length - 2)
-            For Each fCurr In sExt 'besides, these files have a lot of identical properties
+            ReDim sReturn(fMatches.Length - 2)
+            For Each fCurr In fMatches 'besides, these files have a lot of identical properties
                 If StrComp(fCurr.FullName, Filename) <> 0 AndAlso _
                     mTypes.ExtSupported(fType, fCurr.Extension) Then
                     'getting the impression that there are better ways to to this :(
@@ -324,7 +324,7 @@ Partial Public Class frmMain
 
     Private Sub DoFrameAdjustment(ByVal ChangeStart As Boolean, ByVal Forward As Boolean)
         Dim newPos As Double, currPosition As Double, ForwardVal As Integer
-        Dim lvMOuse As ListViewItem
+        Dim lvItem As ListViewItem
 
         ' This only works on exactly one selected row that has both a start and an end.
         If lvPositions.SelectedItems.Count <> 1 Then Exit Sub
@@ -349,18 +349,18 @@ Partial Public Class frmMain
         mPlayer.Ctlcontrols.currentPosition = currPosition
 
         newPos = currPosition + (ForwardVal * FineResolution.Value)
-        lvMOuse = lvPositions.SelectedItems(0)
+        lvItem = lvPositions.SelectedItems(0)
 
         ' A step that would make the start reach the end, or the end reach the start, is ignored.
         ' Rounding to 3 places matches the millisecond format of SecToMin.
         If ChangeStart Then
             'adjust start time
-            If newPos >= MinToSec(lvMOuse.SubItems(1).Text) Then Exit Sub
-            lvMOuse.SubItems(0).Text = SecToMin(Math.Round(newPos, 3))
+            If newPos >= MinToSec(lvItem.SubItems(1).Text) Then Exit Sub
+            lvItem.SubItems(0).Text = SecToMin(Math.Round(newPos, 3))
         Else
             'adjust end time
-            If newPos <= MinToSec(lvMOuse.SubItems(0).Text) Then Exit Sub
-            lvMOuse.SubItems(1).Text = SecToMin(Math.Round(newPos, 3))
+            If newPos <= MinToSec(lvItem.SubItems(0).Text) Then Exit Sub
+            lvItem.SubItems(1).Text = SecToMin(Math.Round(newPos, 3))
         End If
 
         MPcontrols.RefreshPositions()
@@ -437,18 +437,18 @@ Partial Public Class frmMain
 
     Private Sub lvSelectionInit()
         'selection initializer
-        Dim lvMOuse As ListViewItem
+        Dim lvItem As ListViewItem
 
-        lvMOuse = lvPositions.SelectedItems(0)
+        lvItem = lvPositions.SelectedItems(0)
         'store start and end seconds for later use
         'gotta be careful with the order
-        mSelStrt = MinToSec(lvMOuse.Text)
+        mSelStrt = MinToSec(lvItem.Text)
         'in case the user did not specify end point, there is no end to store
-        If lvMOuse.SubItems.Count = 1 Then Exit Sub
+        If lvItem.SubItems.Count = 1 Then Exit Sub
 
-        mSelStop = MinToSec(lvMOuse.SubItems(1).Text)
+        mSelStop = MinToSec(lvItem.SubItems(1).Text)
 
-        lvMOuse = Nothing
+        lvItem = Nothing
         DisplayFineControls(True)
     End Sub
     '----
@@ -531,22 +531,22 @@ Partial Public Class frmMain
         ' Callers must make sure mItems has been allocated and holds at least one row.
         If IsNothing(mItems(0)) Then Exit Sub
 
-        Dim lvItems As ListViewItem
-        Dim i As Integer, mIndex As Integer
+        Dim lvItem As ListViewItem
+        Dim i As Integer, iIndex As Integer
 
         With lvPositions
             If .SelectedItems.Count = 0 Then
-                ' With nothing selected, mIndex is the last index, so the pasted rows go after the
+                ' With nothing selected, iIndex is the last index, so the pasted rows go after the
                 ' last row. Otherwise they go right after the first selected row.
-                mIndex = .Items.Count - 1
+                iIndex = .Items.Count - 1
             Else
-                mIndex = .SelectedItems(0).Index
+                iIndex = .SelectedItems(0).Index
             End If
 
             For i = 1 To mItems.Length
                 'insert clones
-                lvItems = mItems(i - 1).Clone
-                .Items.Insert(mIndex + i, lvItems)
+                lvItem = mItems(i - 1).Clone
+                .Items.Insert(iIndex + i, lvItem)
             Next
         End With
     End Sub
@@ -648,24 +648,24 @@ Partial Public Class frmMain
 
     Private Function MinToSec(ByVal Min As String) As Double
         Dim iVal As Double
-        Dim skA() As String
+        Dim sFields() As String
 
         ' This accepts "ss", "mm:ss" or "HH:mm:ss", with a fractional last field. For example
         ' "01:15.500" gives 75.5 and "1:02:03" gives 3723. Four or more fields fall through and
         ' return 0.
-        skA = Split(Min, ":")
+        sFields = Split(Min, ":")
 
-        Select Case UBound(skA)
+        Select Case UBound(sFields)
             Case 0
-                Return Val(skA(0))
+                Return Val(sFields(0))
             Case 1
-                iVal = Val(skA(0)) * 60
-                iVal += Val(skA(1))
+                iVal = Val(sFields(0)) * 60
+                iVal += Val(sFields(1))
                 Return iVal
             Case 2
-                iVal = Val(skA(0)) * 3600
-                iVal += Val(skA(1)) * 60
-                iVal += Val(skA(2))
+                iVal = Val(sFields(0)) * 3600
+                iVal += Val(sFields(1)) * 60
+                iVal += Val(sFields(2))
                 Return iVal
         End Select
 

@@ -71,16 +71,16 @@ Partial Public Class frmMain
     Private Sub UpdateEstSize()
 
         Dim OutSize As Double
-        Dim mFileInfo As FileInfo
-        Dim mFileSize As Long
+        Dim FI As FileInfo
+        Dim FileSize As Long
 
         ' Without a handler or a fully opened media, the duration is not usable, so the label
         ' keeps its last value.
         If mHandler Is Nothing = True Then Exit Sub                 'no file has been opened yet
         If mPlayer.openState <> WMPLib.WMPOpenState.wmposMediaOpen Then Exit Sub        'no file has been opened yet
 
-        mFileInfo = New FileInfo(mHandler.InputFile)
-        mFileSize = mFileInfo.Length
+        FI = New FileInfo(mHandler.InputFile)
+        FileSize = FI.Length
 
         If radTime.Checked = True Then          'time is specified
 
@@ -93,10 +93,10 @@ Partial Public Class frmMain
             ' A time longer than the media means the whole file, so the estimate never exceeds
             ' the file size.
             If Time > mPlayer.currentMedia.duration Then
-                OutSize = mFileSize / 1024
+                OutSize = FileSize / 1024
 
             Else
-                OutSize = (Time / mPlayer.currentMedia.duration) * (mFileSize / 1024)
+                OutSize = (Time / mPlayer.currentMedia.duration) * (FileSize / 1024)
 
             End If
 
@@ -110,7 +110,7 @@ Partial Public Class frmMain
             ' unchanged instead.
             If numPcs.Value = 0 Then Exit Sub
 
-            OutSize = CDbl(mFileSize / numPcs.Value / 1024)
+            OutSize = CDbl(FileSize / numPcs.Value / 1024)
 
         End If
 
@@ -122,7 +122,7 @@ Partial Public Class frmMain
                 ' Val reads only the leading number, so "700 kb" gives 700 and text without a
                 ' leading digit gives 0.
                 OutSize = Val(cbSize.Text)
-                If OutSize > (mFileSize / 1024) Then OutSize = (mFileSize / 1024)
+                If OutSize > (FileSize / 1024) Then OutSize = (FileSize / 1024)
             End If
 
         End If
