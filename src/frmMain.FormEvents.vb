@@ -177,8 +177,6 @@ Partial Public Class frmMain
     End Sub
 
     Private Overloads Sub SaveOutput(Optional ByVal Mode As AbstractMediaHandler.Mode = AbstractMediaHandler.Mode.SaveSelected)
-        Dim AboveDir As String
-
         ' FinishTheList returns False when no marks exist, so saving with an empty list does
         ' nothing. It also closes an open-ended last mark and pauses the player.
         If Not FinishTheList() Then
@@ -196,7 +194,6 @@ Partial Public Class frmMain
 
         If Me.dlgSaveFile.ShowDialog = Windows.Forms.DialogResult.OK Then
             Dim OutFile As String
-            Dim NewDir As String
 
             OutFile = Me.dlgSaveFile.FileName
             ' Only an exact string match with the input path is refused.
@@ -205,7 +202,6 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            AboveDir = System.AppDomain.CurrentDomain.BaseDirectory()
             If Len(OutFile) > 0 Then
                 Me.mainTabs.SelectedTab = Me.tabTrace
                 Me.statMain.Text = "Saving output..."
@@ -344,10 +340,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        Dim mnu As MenuItem
-        mnu = CType(sender, MenuItem)
-
-        If mnu Is Me.mnuPlaySel Then
+        If sender Is Me.mnuPlaySel Then
             PlayAllSelected()
         Else
             PlayAllNotSelected()
@@ -360,7 +353,6 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        ReDim mPlaySegments(0)
         mPlaySegments = GetSegmentArray(AbstractMediaHandler.Mode.SaveSelected)
         PlaySelectedSegments()
     End Sub
@@ -370,7 +362,6 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        ReDim mPlaySegments(0)
         mPlaySegments = GetSegmentArray(AbstractMediaHandler.Mode.DeleteSelected)
         ' Marks that cover the whole movie leave no unmarked part to play.
         If mPlaySegments.Length = 0 Then Exit Sub
@@ -595,9 +586,7 @@ Partial Public Class frmMain
                 Return True
             End If
         Next i
-        Dim s() As String = {"Error in reading file ", Filename, vbNewLine, vbNewLine, "Files with extension '", ext, "' are not supported", vbNewLine, "Only .avi, .wmv, .asf, .mpg, .mpeg and .moviclip files are allowed"}
-
-        Throw New ArgumentException(String.Concat(s))
+        Throw New ArgumentException("Error in reading file " & Filename & vbNewLine & vbNewLine & "Files with extension '" & ext & "' are not supported" & vbNewLine & "Only .avi, .wmv, .asf, .mpg, .mpeg and .moviclip files are allowed")
     End Function
 
     Private Sub frmMain_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
@@ -741,9 +730,6 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mPlayer_KeyUpEvent(ByVal sender As Object, ByVal e As _WMPOCXEvents_KeyUpEvent) Handles mPlayer.KeyUpEvent
-        Dim set1 As IWMPSettings
-        Dim ctl1 As IWMPControls
-
         If Not mFileLoaded Then
             Exit Sub
         End If
@@ -788,8 +774,7 @@ Partial Public Class frmMain
                     ToggleFastForward()
                 Else
                     If mPlayer.playState = WMPPlayState.wmppsPlaying Then
-                        set1 = mPlayer.settings
-                        set1.volume += 5
+                        mPlayer.settings.volume += 5
                         MPcontrols.Volume = mPlayer.settings.volume
                     End If
                 End If
@@ -799,8 +784,7 @@ Partial Public Class frmMain
                     ToggleFastReverse()
                 Else
                     If mPlayer.playState = WMPPlayState.wmppsPlaying Then
-                        set1 = mPlayer.settings
-                        set1.volume -= 5
+                        mPlayer.settings.volume -= 5
                         MPcontrols.Volume = mPlayer.settings.volume
                     End If
                 End If
@@ -838,7 +822,7 @@ Partial Public Class frmMain
         desc = pErrorItem.errorDescription
 
         ' The error code is shown in hexadecimal.
-        s = "Error " & (pErrorItem.errorCode.ToString("X") & (" in " & (pMediaObject.sourceURL & (vbNewLine & desc))))
+        s = "Error " & pErrorItem.errorCode.ToString("X") & " in " & pMediaObject.sourceURL & vbNewLine & desc
         MessageBox.Show(s, "Player Error")
     End Sub
 

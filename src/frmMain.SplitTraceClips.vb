@@ -49,9 +49,7 @@ Partial Public Class frmMain
 
         'set the radio button corresponding to the numeric control entered to select the option
 
-        Dim FocusedControl As Control = DirectCast(sender, Control)
-
-        If FocusedControl Is numPcs Then
+        If sender Is numPcs Then
             radPieces.Checked = True
         Else
             radTime.Checked = True
@@ -88,7 +86,7 @@ Partial Public Class frmMain
 
             ' The sum is worked out in Decimal and then widened to Double, so 1 h 2 min 3 s
             ' gives 3723.
-            Time = (CDec(numHr.Value) * 3600) + (CDec(numMin.Value) * 60) + numSec.Value
+            Time = (numHr.Value * 3600) + (numMin.Value * 60) + numSec.Value
 
             ' A time longer than the media means the whole file, so the estimate never exceeds
             ' the file size.
